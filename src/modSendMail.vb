@@ -622,7 +622,7 @@ Module modSendMail
             Dim retval As Long
             ' BaseDirectory ends in "\", so this strips it. For example "C:\App\" becomes
             ' "C:\App", and the file name is appended after a new "\".
-            buf = buf.Substring(0, buf.LastIndexOf("\"))
+            buf = buf.Substring(0, buf.LastIndexOf(IO.Path.DirectorySeparatorChar))
             buf = buf & "\" & "sybeVel.config"
             glbConfigFile = buf
             retval = WritePrivateProfileString("Einstellungen", "Server", glbServer, buf)
@@ -652,7 +652,7 @@ Module modSendMail
         Dim buf As String
         Try
             buf = GetAppPath()
-            buf = buf.Substring(0, buf.LastIndexOf("\"))
+            buf = buf.Substring(0, buf.LastIndexOf(IO.Path.DirectorySeparatorChar))
             buf = buf & "\" & "sybeVel.config"
             If FileIO.FileSystem.FileExists(buf) = False Then
                 LogError("Konfigurationsdatei " & buf & " nicht gefunden.")
@@ -720,7 +720,7 @@ Module modSendMail
         ' program folder. The trailing backslash lets file names be appended directly at 727.
         glbEmailpfad = GetOption("EMailpfad")
         If glbEmailpfad = "" Then glbEmailpfad = GetOption("Vorlagenpfad")
-        If glbEmailpfad = "" Then glbEmailpfad = Application.ExecutablePath.Substring(0, Application.ExecutablePath.LastIndexOf("\"))
+        If glbEmailpfad = "" Then glbEmailpfad = Application.ExecutablePath.Substring(0, Application.ExecutablePath.LastIndexOf(IO.Path.DirectorySeparatorChar))
         If glbEmailpfad <> "" And (Not glbEmailpfad.EndsWith("\")) Then glbEmailpfad = glbEmailpfad & "\"
 
         ' Direct mode skips this check, since each mail then goes to the recipient's own mail
