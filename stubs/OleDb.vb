@@ -1,10 +1,13 @@
 ' Stand-in for the OLE DB provider (System.Data.OleDb), which Mono does not implement. It holds
 ' only the members the program uses and hands the work on: the Access data file
-' (Provider=Microsoft.ACE.OLEDB.12.0, frdaten.mdb here an SQLite file) to Mono.Data.Sqlite. As in
+' (Provider=Microsoft.ACE.OLEDB.12.0, frdaten.mdb here an SQLite file) to Mono.Data.Sqlite, and
+' the SQL Server that the ODBC data source names (Provider=SQLOleDB) to MariaDB through the package
+' MySqlConnector, with the server, database, user and password of the connect string. As in
 ' OLE DB, "?" parameters bind by position whatever their names. A type in the project's own
 ' sources wins over the framework's of the same name, so this one is compiled into ElneVan.
 Imports System.Data.Common
 Imports Mono.Data.Sqlite
+Imports MySqlConnector
 
 Namespace Global.System.Data.OleDb
     Public Class OleDbConnection
@@ -20,6 +23,10 @@ Namespace Global.System.Data.OleDb
             Dim provider As String = If(parts.ContainsKey("Provider"), parts("Provider").ToString(), "")
             If provider.StartsWith("Microsoft.ACE.OLEDB", StringComparison.OrdinalIgnoreCase) Then
                 Inner = New SqliteConnection("Data Source=" & parts("Data Source").ToString().Replace("\", "/"))
+            ElseIf provider.Equals("SQLOleDB", StringComparison.OrdinalIgnoreCase) Then
+                parts.Remove("Provider")
+                parts.Remove("Integrated Security")
+                Inner = New MySqlConnection(parts.ConnectionString)
             Else
                 Throw New InvalidOperationException("Der Provider '" & provider & "' ist nicht registriert.")
             End If

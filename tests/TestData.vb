@@ -37,6 +37,19 @@ Module TestData
         Return folder
     End Function
 
+    ''' <summary>
+    ''' The tables of src/schema.sql, new, in the MariaDB database elnevan that .ci/mariadb makes,
+    ''' connected through an ODBC connect string as the settings give it; returns that string.
+    ''' </summary>
+    Public Function MakeMariaData() As String
+        glbDatenanbindung = "ODBC-Verbindung"
+        glbDatenconnect = "ODBC;Database=elnevan;Server=127.0.0.1;UID=elnevan;PWD=elnevan;"
+        OpenConnection()
+        Sql("DROP TABLE IF EXISTS EMailsToSend, sysOptions").ExecuteNonQuery()
+        Sql(File.ReadAllText(Path.Combine(AppDir, "schema.sql"))).ExecuteNonQuery()
+        Return glbDatenconnect
+    End Function
+
     Public Function Sql(text As String, ParamArray values() As Object) As Data.Common.DbCommand
         If dbConn.State <> Data.ConnectionState.Open Then dbConn.Open()
         Dim cmd As Data.Common.DbCommand = dbConn.CreateCommand()
@@ -56,6 +69,24 @@ Module TestData
         Sql("INSERT INTO EMailsToSend (emID, emTo, emFrom, emSubject, SendeDatumGeplant, SendeDatum, Status, Freigabe, ec, LetzterFehler) VALUES (?, 'to@example.org', 'from@example.org', ?, '2026-12-01 10:00:00', ?, ?, -1, 1, 'Fehler')",
                 id, "Betreff " & id, If(sent, DBNull.Value), If(sent Is Nothing, 2, 0)).ExecuteNonQuery()
     End Sub
+
+    ''' <summary>
+    ''' Runs action and gives each message box that it shows the answer (under Mono a message box
+    ''' is a Form); returns their captions.
+    ''' </summary>
+    Public Function Answering(answer As DialogResult, action As Action) As List(Of String)
+        Dim captions As New List(Of String)
+        Using t As New Timer With {.Interval = 50}
+            AddHandler t.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                       If f.GetType().Name = "MessageBoxForm" Then captions.Add(f.Text) : f.DialogResult = answer
+                                   Next
+                               End Sub
+            t.Start()
+            action()
+        End Using
+        Return captions
+    End Function
 
     Public Function ShowForm() As Form1
         Dim f As New Form1()
