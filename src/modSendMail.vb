@@ -32,7 +32,7 @@ Module modSendMail
     Sub SaveMail(ByVal m As MailMessage, ByVal Filename As String)
         Try
             Dim smtp As New SmtpClient()
-            smtp.UseDefaultCredentials = True
+            smtp.Credentials = CredentialCache.DefaultNetworkCredentials
             ' A temporary pickup directory for emails
             Dim tempPath As String = IO.Path.GetTempPath
             Dim dirGuid As Guid = Guid.NewGuid
@@ -191,7 +191,7 @@ Module modSendMail
                 ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
                 smtp.Credentials = New NetworkCredential(glbUsername, glbPWD)
             Else
-                smtp.UseDefaultCredentials = True
+                smtp.Credentials = CredentialCache.DefaultNetworkCredentials
             End If
 
             smtp.Port = glbPort
@@ -215,7 +215,7 @@ Module modSendMail
                     smtp.Host = smtpServer
                     smtp.Port = 25
                     smtp.Timeout = 5000
-                    smtp.UseDefaultCredentials = True
+                    smtp.Credentials = CredentialCache.DefaultNetworkCredentials
                     smtp.Send(m)
                 End If
             Else
@@ -409,7 +409,7 @@ Module modSendMail
                 mSmtp.Credentials = SmtpUserInfo
                 mSmtp.EnableSsl = EnableSSL
             Else
-                mSmtp.UseDefaultCredentials = True
+                mSmtp.Credentials = CredentialCache.DefaultNetworkCredentials
             End If
             ' Send the Email 
             mSmtp.Send(m)
@@ -468,7 +468,7 @@ Module modSendMail
                         smtpclient.Host = MailServer
                         smtpclient.Port = 25
                         smtpclient.Timeout = 5000
-                        smtpclient.UseDefaultCredentials = True
+                        smtpclient.Credentials = CredentialCache.DefaultNetworkCredentials
                         Try
                             smtpclient.Send(m)
                             ' Empfänger mit vorhandenem enw in die datenbank schreiben

@@ -1,7 +1,7 @@
 ' Stand-in for the IE DOM's COM interop type mshtml.HTMLImg, which is not to be had here. It holds
 ' only the members HTMLEmbedImages and HTMLResizeImages use, so that they compile; nothing
 ' implements it.
-Namespace mshtml
+Namespace Global.mshtml
     Public Interface HTMLImg
         Property src As String
         Property alt As String
