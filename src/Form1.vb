@@ -76,6 +76,7 @@ Public Class Form1
         Timer1 = New System.Timers.Timer
         ' 1000 ms between status polls.
         Timer1.Interval = 1000
+        Timer1.Start()
         UpdateStatus()
         UpdateEinstellungen()
         UpdateWarteschlange()

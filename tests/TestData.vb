@@ -91,6 +91,10 @@ Module TestData
     Public Function ShowForm() As Form1
         Dim f As New Form1()
         f.Show()
+        ' Nothing stops the program's status timer when its window goes, as the program ends then;
+        ' a test's window stops it here.
+        Dim timer As Timers.Timer = GetType(Form1).GetField("_Timer1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)
+        AddHandler f.Disposed, Sub() timer.Stop()
         Application.DoEvents()
         Return f
     End Function
