@@ -104,10 +104,10 @@ Public Class frmSelectDSN
             glbDatenanbindung = "ODBC-Verbindung"
             ' The connection string is kept only in encrypted form.
             glbDatenconnect = EncryptODBC(strConnect)
+            OpenConnection()
+            DialogResult = DialogResult.OK
+            Close()
         End If
-        OpenConnection()
-        DialogResult = DialogResult.OK
-        Close()
     End Sub
 
     Private Sub cmdQuit_Click(sender As Object, e As EventArgs) Handles cmdQuit.Click
@@ -158,11 +158,12 @@ Public Class frmSelectDSN
             If regString = "" Then
                 regString = regKeyOdbcIniDSN.GetValue("UID", "")
                 If regString <> "" Then txtUID.Text = regString
+                txtUID.Enabled = (regString = "")
                 regString = regKeyOdbcIniDSN.GetValue("PWD", "")
                 If regString <> "" Then txtPWD.Text = regString
-                txtPWD.Enabled = (regString = "")
+            Else
+                txtUID.Enabled = False
             End If
-            txtUID.Enabled = (regString = "")
             txtPWD.Enabled = (regString = "")
         End If
     End Sub

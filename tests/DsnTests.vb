@@ -38,7 +38,21 @@ Public Class DsnTests
     End Sub
 
     <Fact>
-    Sub OkWithoutPasswordWarnsAndStaysOpen()
+    Sub OkTakesTypedUserWhereDsnStoresOnlyPassword()
+        AddDsn("Database", "elnevan", "Server", "127.0.0.1", "PWD", "elnevan")
+        Using dlg As New frmSelectDSN()
+            dlg.Show()
+            dlg.ListBox1.SelectedItem = "ElneVanTest"
+            Assert.Equal({True, False}, {dlg.txtUID.Enabled, dlg.txtPWD.Enabled})
+            dlg.txtUID.Text = "elnevan"
+            dlg.cmdOK.PerformClick()
+            Assert.Equal(DialogResult.OK, dlg.DialogResult)
+        End Using
+        Assert.Contains("UID=elnevan;", DecryptODBC(glbDatenconnect))
+    End Sub
+
+    <Fact>
+    Sub OkWithoutPasswordOrWithoutDsnKeyStaysOpen()
         AddDsn("Database", "elnevan", "Server", "127.0.0.1", "UID", "elnevan")
         glbDatenconnect = "vorher"
         Using dlg As New frmSelectDSN()
@@ -46,6 +60,10 @@ Public Class DsnTests
             dlg.ListBox1.SelectedItem = "ElneVanTest"
             Assert.Equal({"Fehler"}, Answering(DialogResult.OK, AddressOf dlg.cmdOK.PerformClick))
             Assert.True(dlg.Visible)
+            Registry.CurrentUser.DeleteSubKeyTree(Odbc & "ElneVanTest")
+            dlg.cmdOK.PerformClick()
+            Assert.True(dlg.Visible)
+            Assert.NotEqual(DialogResult.OK, dlg.DialogResult)
         End Using
         Assert.Equal("vorher", glbDatenconnect)
     End Sub
