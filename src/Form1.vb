@@ -433,8 +433,7 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Relies on dbConn set by an earlier Connect. Every error is swallowed, so a failed delete
-    ''' leaves the row with no message.
+    ''' Relies on dbConn set by an earlier Connect. A failed delete shows its error.
     ''' </summary>
     Sub DeleteMail(id As String)
         Dim sql As String
@@ -463,6 +462,7 @@ Public Class Form1
                 oCmd.ExecuteNonQuery()
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Fehler")
         End Try
     End Sub
 
@@ -485,14 +485,14 @@ Public Class Form1
 
             If dbConn.State = ConnectionState.Open Then
                 ' Puts the mail back into the queue: error count zero, no send date, error text
-                ' cleared, Freigabe -1, planned for now. Every error is swallowed, so a failed
-                ' update leaves the row unchanged with no message.
+                ' cleared, Freigabe -1, planned for now. A failed update shows its error.
                 sql = "UPDATE " & MailsTable & " SET ec=0,SendeDatum=Null, Status=2, LetzterFehler='',Freigabe=-1,SendeDatumGeplant=NOW() WHERE emID=?"
                 oCmd = New OleDbCommand(sql, dbConn)
                 oCmd.Parameters.AddWithValue("@emID", id)
                 oCmd.ExecuteNonQuery()
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Fehler")
         End Try
     End Sub
 
