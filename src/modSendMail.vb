@@ -91,7 +91,7 @@ Module modSendMail
         If emID = "" Then emID = Guid.NewGuid.ToString
         ' Status 2 and Freigabe -1 are the values SendAllMails selects. The default planned date
         ' of 1/1/2000 makes the mail due on the next run. Only emID is passed as a parameter.
-        Dim s As String = "INSERT INTO " & tableOwner & "(emID,emTo,emSubject,emBody,emHTMLBody,emAttachments,emPrioritaet,emCC,emBCC,emFrom,SendeDatumGeplant,Status,Code,Name,AdressenName,Freigabe) VALUES (" & "?," & tTN(emTo) & "," & tTN(emSubject) & "," & tTN(emBody) & "," & tTN(emHTMLBody) & "," & tTN(emAttachments) & "," & emPrioritaet & "," & tTN(emCC) & "," & tTN(emBCC) & "," & tTN(emFrom) & ",'" & SendeDatumGeplant & "',2," & tTN(Code) & "," & tTN(Name) & "," & tTN(AdressenName) & "," & Freigabe & ")"
+        Dim s As String = "INSERT INTO " & tableOwner & "(emID,emTo,emSubject,emBody,emHTMLBody,emAttachments,emPrioritaet,emCC,emBCC,emFrom,SendeDatumGeplant,Status,Code,Name,AdressenName,Freigabe) VALUES (" & "?," & tTN(emTo) & "," & tTN(emSubject) & "," & tTN(emBody) & "," & tTN(emHTMLBody) & "," & tTN(emAttachments) & "," & emPrioritaet & "," & tTN(emCC) & "," & tTN(emBCC) & "," & tTN(emFrom) & ",'" & SendeDatumGeplant.ToString("yyyy-MM-dd HH:mm:ss") & "',2," & tTN(Code) & "," & tTN(Name) & "," & tTN(AdressenName) & "," & Freigabe & ")"
         Dim cmd As New OleDb.OleDbCommand
         cmd.CommandText = s
         cmd.Connection = dbConn
@@ -134,12 +134,13 @@ Module modSendMail
             ' Only the first resolved address is tried. Success means the server sent the 220
             ' greeting.
             Dim _IPEndPoint As New Net.IPEndPoint(_IPHost.AddressList(0), port)
-            Dim _Socket As New Net.Sockets.Socket(_IPEndPoint.AddressFamily, Net.Sockets.SocketType.Stream, Net.Sockets.ProtocolType.Tcp)
-            _Socket.Connect(_IPEndPoint)
-            If Not CheckResponse(_Socket, 220) Then
-                Return False
-            End If
-            Return True
+            Using _Socket As New Net.Sockets.Socket(_IPEndPoint.AddressFamily, Net.Sockets.SocketType.Stream, Net.Sockets.ProtocolType.Tcp)
+                _Socket.Connect(_IPEndPoint)
+                If Not CheckResponse(_Socket, 220) Then
+                    Return False
+                End If
+                Return True
+            End Using
         Catch ex As Exception
             Return False
         End Try
@@ -217,6 +218,8 @@ Module modSendMail
                     smtp.Timeout = 5000
                     smtp.Credentials = CredentialCache.DefaultNetworkCredentials
                     smtp.Send(m)
+                Else
+                    Throw New Exception("Mx Server not found.")
                 End If
             Else
                 smtp.Send(m)
@@ -400,6 +403,7 @@ Module modSendMail
             mSmtp.Host = MailServer
             mSmtp.Port = MailPort
             mSmtp.Timeout = 10000
+            mSmtp.EnableSsl = EnableSSL
             ' Username and password are optional
             If AuthPassword IsNot Nothing And AuthUsername IsNot Nothing Then
                 ' SecurityProtocol is process-wide, so every later connection in this process uses
@@ -407,7 +411,6 @@ Module modSendMail
                 ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
                 Dim SmtpUserInfo As New NetworkCredential(AuthUsername, AuthPassword)
                 mSmtp.Credentials = SmtpUserInfo
-                mSmtp.EnableSsl = EnableSSL
             Else
                 mSmtp.Credentials = CredentialCache.DefaultNetworkCredentials
             End If
@@ -520,6 +523,8 @@ Module modSendMail
         End Using
         ' The resized image keeps the file format of the source.
         resizedImage.Save(SaveTo, originalImage.RawFormat)
+        resizedImage.Dispose()
+        originalImage.Dispose()
     End Sub
 
     Function CreateMailMessageFromDatabase(ByVal dt As OleDb.OleDbDataReader) As MailMessage
@@ -566,11 +571,11 @@ Module modSendMail
             ' ReplyTo
             myMail.ReplyToList.Add(myMail.From)
             ' Subject
-            myMail.Subject = dt("emSubject")
+            myMail.Subject = tNZ(dt("emSubject"), "")
             ' Textfelder holen
             Dim emHTMLBody As String = ""
             emHTMLBody = tNZ(dt("emHTMLBody"), "")
-            Dim emBody As String = dt("emBody")
+            Dim emBody As String = tNZ(dt("emBody"), "")
 
             ' Hat der Datensatz ein Textfeld ?
             If emHTMLBody = "" And emBody <> "" Then
@@ -819,6 +824,7 @@ Module modSendMail
             Comando2.Parameters.AddWithValue("?", Lesegerät("emID"))
             Comando2.ExecuteNonQuery()
         End While
+        Lesegerät.Close()
     End Sub
 
     Sub LogError(ByVal msg)

@@ -44,10 +44,39 @@ Public Class MailTests
     End Sub
 
     <Fact>
-    Sub SendToServerThatDoesNotListenReportsFailure()
+    Sub SendThatReachesNoServerReportsFailure()
         UseServer(Server.Configuration.Port + 1, "", "")
         Assert.Equal({"Hinweis"}, Answering(DialogResult.OK, Sub() SendTest("absender@example.org", "empfaenger@example.org")))
+        glbSendDirect = True
+        Assert.Equal({"Hinweis"}, Answering(DialogResult.OK, Sub() SendTest("absender@example.org", "jemand@elnevan.invalid")))
         Assert.Equal(0, Server.ReceivedEmailCount)
+    End Sub
+
+    <Fact>
+    Sub SendMailWithSslAndNoLoginNeedsServerWithTls()
+        Dim m As New Net.Mail.MailMessage("absender@example.org", "empfaenger@example.org", "Betreff", "Text")
+        Assert.False(SendMail(m, "127.0.0.1", Server.Configuration.Port, True))
+        Assert.Equal(0, Server.ReceivedEmailCount)
+    End Sub
+
+    <Fact>
+    Sub SendAllMailsSendsDueHtmlOnlyMailAndKeepsPlannedDate()
+        WriteConfig("Server=127.0.0.1", "Port=" & Server.Configuration.Port, "SplitRecipients=0", "Datenanbindung=Access-Datenbank", "Datenpfad=" & MakeAccessData())
+        UseServer(Server.Configuration.Port, "", "")
+        Dim planned As Date = Now.Date.AddDays(1).AddHours(10)
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            InsertMailIntoDatabase("empfaenger@example.org", "", "", "<p>Hallo</p>", "absender@example.org", emID:="html")
+            InsertMailIntoDatabase("spaeter@example.org", "Später", "Text", "", "absender@example.org", SendeDatumGeplant:=planned, emID:="spaeter")
+            SendAllMails()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Dim mail As SmtpMessage = Assert.Single(Server.ReceivedEmail)
+        Assert.Equal("empfaenger@example.org", Assert.Single(mail.ToAddresses).Address)
+        Assert.Contains("<p>Hallo</p>", mail.MessageParts(0).BodyData)
+        Assert.Equal(planned, CDate(Sql("SELECT SendeDatumGeplant FROM EMailsToSend WHERE emID = ?", "spaeter").ExecuteScalar()))
     End Sub
 
     <Fact>
