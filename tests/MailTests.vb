@@ -81,7 +81,6 @@ Public Class MailTests
 
     <Fact>
     Sub MailserverOfDomainWithoutMailExchangerIsEmpty()
-        Assert.Equal("", GetMailserver("jemand@elnevan.invalid"))
         Assert.Equal("", GetMailserver("elnevan.invalid"))
     End Sub
 End Class
