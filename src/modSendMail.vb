@@ -36,8 +36,8 @@ Module modSendMail
             ' A temporary pickup directory for emails
             Dim tempPath As String = IO.Path.GetTempPath
             Dim dirGuid As Guid = Guid.NewGuid
-            ' A new GUID-named folder ensures that Dir at 48 finds exactly the one .eml file that
-            ' SmtpClient wrote under a generated name.
+            ' A new GUID-named folder ensures that the Dir below finds exactly the one .eml file
+            ' that SmtpClient wrote under a generated name.
             MkDir(tempPath & dirGuid.ToString)
             smtp.PickupDirectoryLocation = tempPath & dirGuid.ToString
             smtp.DeliveryMethod = SmtpDeliveryMethod.SpecifiedPickupDirectory
@@ -342,7 +342,7 @@ Module modSendMail
 
         ' The leading comma lets each Replace tag every address, the first one included. Example:
         ' "a@x, b@y" becomes ",TO:a@x,TO: b@y", which splits into "", "TO:a@x" and "TO: b@y". An
-        ' empty list gives "TO:" with an empty address, which 331 skips.
+        ' empty list gives "TO:" with an empty address, which the loop below skips.
         Dim toAddr As String = "," & m.[To].ToString
         Dim ccAddr As String = "," & m.CC.ToString
         Dim bccAddr As String = "," & m.Bcc.ToString
@@ -722,7 +722,7 @@ Module modSendMail
             Exit Sub
         End If
         ' The database option wins over the config file value. Then come Vorlagenpfad and the
-        ' program folder. The trailing backslash lets file names be appended directly at 727.
+        ' program folder. The trailing backslash lets the .eml file names below be appended.
         glbEmailpfad = GetOption("EMailpfad")
         If glbEmailpfad = "" Then glbEmailpfad = GetOption("Vorlagenpfad")
         If glbEmailpfad = "" Then glbEmailpfad = Application.ExecutablePath.Substring(0, Application.ExecutablePath.LastIndexOf(IO.Path.DirectorySeparatorChar))
@@ -808,7 +808,7 @@ Module modSendMail
                 ' Die Übertragungsversuche werden quadratisch erhöht: 2^1, 2^2, 2^3 usw.
                 ec = ec + Lesegerät("ec")
                 ' Worked example of the retry delay: a first failure gives ec 1 and a 1-hour wait,
-                ' then 2, 4 and 8 hours. Once ec reaches MAIL_MAX_ERRORS (4), the query at 691 no
+                ' then 2, 4 and 8 hours. Once ec reaches MAIL_MAX_ERRORS (4), the query above no
                 ' longer selects the row.
                 Dim zd As DateTime = Now.AddHours(2 ^ (ec - 1))
                 ' Status stays 2, so the row stays queued. Moving SendeDatumGeplant into the
