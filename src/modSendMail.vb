@@ -752,61 +752,61 @@ Module modSendMail
         ' Picks rows that are due, released, queued, under the error limit and not yet sent, with
         ' the earliest planned date first.
         s = "SELECT * FROM " & tableOwner & " WHERE (SendeDatumGeplant<NOW()) AND (Freigabe=-1) AND (Status=2) AND (ec<" & MAIL_MAX_ERRORS & ") AND (SendeDatum Is Null)  ORDER BY SendeDatumGeplant"
-        Dim Comando As New OleDb.OleDbCommand ' erstelle ein geeignetes OleDbCommand-Objekt
-        Comando.CommandText = s
-        Comando.Connection = dbConn
-        Dim Lesegerät As OleDb.OleDbDataReader
+        Dim cmd As New OleDb.OleDbCommand ' erstelle ein geeignetes OleDbCommand-Objekt
+        cmd.CommandText = s
+        cmd.Connection = dbConn
+        Dim reader As OleDb.OleDbDataReader
         Dim m As MailMessage
         Dim ec As Long
         Dim res As Boolean
         Dim FileRoot As String
         Try
-            Lesegerät = Comando.ExecuteReader
+            reader = cmd.ExecuteReader
         Catch ex As Exception
             LogError("Fehler beim Datenbankzugriff:" & ex.Message)
             Exit Sub
         End Try
 
-        While Lesegerät.Read
+        While reader.Read
             glbLasterror = ""
             ec = 0
-            m = CreateMailMessageFromDatabase(Lesegerät)
+            m = CreateMailMessageFromDatabase(reader)
             If Not m Is Nothing Then
                 If glbSendDirect Then
-                    res = SendMailDirect(m, tableOwner, Lesegerät("emID"))
+                    res = SendMailDirect(m, tableOwner, reader("emID"))
                 Else
                     ' Splitting happens only when the total of To, CC and Bcc exceeds
                     ' glbSplitRecipients. A value of zero or less turns splitting off. In direct
                     ' mode this setting is not used.
                     If m.To.Count + m.CC.Count + m.Bcc.Count > glbSplitRecipients And glbSplitRecipients > 0 Then
-                        res = SendMailSplit(m, glbServer, glbPort, glbUseSSL, glbUsername, glbPWD, tableOwner, Lesegerät("emID"))
+                        res = SendMailSplit(m, glbServer, glbPort, glbUseSSL, glbUsername, glbPWD, tableOwner, reader("emID"))
                     Else
                         res = SendMail(m, glbServer, glbPort, glbUseSSL, glbUsername, glbPWD)
                     End If
                 End If
 
                 If Not res Then
-                    LogError("Mail " & Lesegerät("emID") & " nicht gesendet.")
+                    LogError("Mail " & reader("emID") & " nicht gesendet.")
                     ec = 1
                 Else
                     If glbSaveToEML Then
-                        FileRoot = glbEmailpfad & Lesegerät("emID") & ".eml"
+                        FileRoot = glbEmailpfad & reader("emID") & ".eml"
                         ' The message is rebuilt from the same reader row for the .eml copy.
                         ' SendMailSplit and SendMailDirect clear and refill the recipient lists of
                         ' m, so the sent object no longer holds the full recipient set.
-                        m = CreateMailMessageFromDatabase(Lesegerät)
+                        m = CreateMailMessageFromDatabase(reader)
                         SaveMail(m, FileRoot)
                     End If
                 End If
             Else
-                LogError("Mail " & Lesegerät("emID") & " konnte nicht erzeugt werden.")
+                LogError("Mail " & reader("emID") & " konnte nicht erzeugt werden.")
                 ec = 1
             End If
             ' Fehler und erneuter Fehler....
             If glbLasterror <> "" Then
                 ' Übertragungsversuche hochzählen. Bei MAIL_MAX_ERRORS Versuchen wird die Mail abgewiesen.
                 ' Die Übertragungsversuche werden quadratisch erhöht: 2^1, 2^2, 2^3 usw.
-                ec = ec + Lesegerät("ec")
+                ec = ec + reader("ec")
                 ' Worked example of the retry delay: a first failure gives ec 1 and a 1-hour wait,
                 ' then 2, 4 and 8 hours. Once ec reaches MAIL_MAX_ERRORS (4), the query above no
                 ' longer selects the row.
@@ -819,12 +819,12 @@ Module modSendMail
                 ' because the query needs Status=2 and a Null SendeDatum.
                 s = "UPDATE " & tableOwner & " SET SendeDatum='" & Now.ToString("yyyy-MM-dd HH:mm:ss") & "',Status=0 WHERE emID=?"
             End If
-            Dim Comando2 As New OleDb.OleDbCommand(s, dbConn)
-            If glbLasterror <> "" Then Comando2.Parameters.AddWithValue("?", glbLasterror)
-            Comando2.Parameters.AddWithValue("?", Lesegerät("emID"))
-            Comando2.ExecuteNonQuery()
+            Dim updateCmd As New OleDb.OleDbCommand(s, dbConn)
+            If glbLasterror <> "" Then updateCmd.Parameters.AddWithValue("?", glbLasterror)
+            updateCmd.Parameters.AddWithValue("?", reader("emID"))
+            updateCmd.ExecuteNonQuery()
         End While
-        Lesegerät.Close()
+        reader.Close()
     End Sub
 
     Sub LogError(ByVal msg)
