@@ -320,7 +320,7 @@ Module modSendMail
     End Structure
 
     Function SendMailSplit(ByVal m As MailMessage, ByVal MailServer As String, Optional ByVal MailPort As Integer = 25, Optional ByVal EnableSSL As Boolean = True, Optional ByVal AuthUsername As String = Nothing, Optional ByVal AuthPassword As String = Nothing, Optional ByVal tbl As String = "", Optional ByVal emID As String = "") As Boolean
-        Dim MAX_RECIPIENTS As Integer = 1
+        Dim AddedRecipients As Integer = 1
         Dim RecipientCounter As Integer = 0
         Dim recAddr As String
         Dim recType As String
@@ -355,24 +355,24 @@ Module modSendMail
             m.[To].Clear()
             m.CC.Clear()
             m.Bcc.Clear()
-            MAX_RECIPIENTS = 0
+            AddedRecipients = 0
             ' glbSplitRecipients is a String compared as a number. Each pass adds addresses until
-            ' that many are added or the list runs out. MAX_RECIPIENTS counts only this pass.
-            Do While RecipientCounter <= allRecipients.GetUpperBound(0) And MAX_RECIPIENTS < glbSplitRecipients
+            ' that many are added or the list runs out. AddedRecipients counts only this pass.
+            Do While RecipientCounter <= allRecipients.GetUpperBound(0) And AddedRecipients < glbSplitRecipients
                 cAddr = allRecipients(RecipientCounter)
                 If cAddr <> "" Then
                     recType = cAddr.Split(":")(0)
                     recAddr = cAddr.Split(":")(1)
                     ' wenn bereits mal versendet, hier ignorieren
                     If recAddr <> "" And Not DeliveredTo.Contains(recAddr & ";") Then
-                        If recType = "TO" Then m.[To].Add(New MailAddress(recAddr)) : DeliveredTo &= recAddr & ";" : MAX_RECIPIENTS += 1
-                        If recType = "CC" Then m.CC.Add(New MailAddress(recAddr)) : DeliveredTo &= recAddr & ";" : MAX_RECIPIENTS += 1
-                        If recType = "BCC" Then m.Bcc.Add(New MailAddress(recAddr)) : DeliveredTo &= recAddr & ";" : MAX_RECIPIENTS += 1
+                        If recType = "TO" Then m.[To].Add(New MailAddress(recAddr)) : DeliveredTo &= recAddr & ";" : AddedRecipients += 1
+                        If recType = "CC" Then m.CC.Add(New MailAddress(recAddr)) : DeliveredTo &= recAddr & ";" : AddedRecipients += 1
+                        If recType = "BCC" Then m.Bcc.Add(New MailAddress(recAddr)) : DeliveredTo &= recAddr & ";" : AddedRecipients += 1
                     End If
                 End If
                 RecipientCounter += 1
             Loop
-            If MAX_RECIPIENTS > 0 Then
+            If AddedRecipients > 0 Then
                 Dim res As Boolean = SendMail(m, MailServer, MailPort, EnableSSL, AuthUsername, AuthPassword)
                 ' Empfänger mit vorhandenem enw in die datenbank schreiben
                 If res = True Then
@@ -391,7 +391,7 @@ Module modSendMail
                     Return False
                 End If
             End If
-        Loop While MAX_RECIPIENTS <> 0
+        Loop While AddedRecipients <> 0
         Return True
     End Function
 
@@ -448,23 +448,23 @@ Module modSendMail
             smtpclient.DeliveryMethod = SmtpDeliveryMethod.Network
 
             ' Bcc, Cc und To einsammeln
-            Dim singlerec As String = m.Bcc.ToString & ", " & m.CC.ToString & ", " & m.[To].ToString
+            Dim allRecipients As String = m.Bcc.ToString & ", " & m.CC.ToString & ", " & m.[To].ToString
             ' und Addressen extrahieren
-            Dim tokens = singlerec.Split(",")
+            Dim tokens = allRecipients.Split(",")
             ' Bcc und Cc leeren
             m.CC.Clear()
             m.Bcc.Clear()
             ' für jede Empfängeradresse:
-            For Each singlerec2 As String In tokens
+            For Each recipient As String In tokens
                 ' To nach jedem Turn leeren
                 m.[To].Clear()
-                singlerec2 = Trim(singlerec2)
+                recipient = Trim(recipient)
                 ' wenn bereits mal versendet, hier ignorieren
-                If singlerec2 <> "" And Not DeliveredTo.Contains(singlerec2 & ";") Then
+                If recipient <> "" And Not DeliveredTo.Contains(recipient & ";") Then
                     ' Empfänger leeren und die aktuelle Adresse übergeben
-                    m.[To].Add(New System.Net.Mail.MailAddress(singlerec2))
+                    m.[To].Add(New System.Net.Mail.MailAddress(recipient))
                     ' MX Server abrufen
-                    MailServer = GetMailserver(singlerec2)
+                    MailServer = GetMailserver(recipient)
                     ' Without a mail exchanger, this recipient is logged and skipped. Delivery to
                     ' the exchanger uses port 25, a 5-second timeout and no login.
                     If MailServer <> "" Then
@@ -475,7 +475,7 @@ Module modSendMail
                         Try
                             smtpclient.Send(m)
                             ' Empfänger mit vorhandenem enw in die datenbank schreiben
-                            DeliveredTo &= singlerec2 & ";"
+                            DeliveredTo &= recipient & ";"
                             Dim cmd As OleDb.OleDbCommand
                             Dim s As String = "UPDATE " & tbl & " SET DeliveredTo=? WHERE emID=?"
                             cmd = New OleDb.OleDbCommand(s, dbConn)
@@ -483,11 +483,11 @@ Module modSendMail
                             cmd.Parameters.AddWithValue("?", emID)
                             cmd.ExecuteNonQuery()
                         Catch ex As Exception
-                            LogError("SendMailDirect (" & singlerec2 & "): " & ex.Message)
+                            LogError("SendMailDirect (" & recipient & "): " & ex.Message)
                             SendMailDirect = False
                         End Try
                     Else
-                        LogError("SendMailDirect(" & singlerec2 & "): Mx Server  not found.")
+                        LogError("SendMailDirect(" & recipient & "): Mx Server  not found.")
                         SendMailDirect = False
                     End If
                 End If
