@@ -24,7 +24,7 @@ Partial Class Form1
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Form1))
         Me.ServiceController1 = New System.ServiceProcess.ServiceController()
-        Me.LBLsTATUS = New System.Windows.Forms.Label()
+        Me.lblStatus = New System.Windows.Forms.Label()
         Me.TabControl1 = New System.Windows.Forms.TabControl()
         Me.TabPage1 = New System.Windows.Forms.TabPage()
         Me.lblMailCount = New System.Windows.Forms.Label()
@@ -93,14 +93,14 @@ Partial Class Form1
         '
         Me.ServiceController1.ServiceName = "SolvaTorMailer"
         '
-        'LBLsTATUS
+        'lblStatus
         '
-        Me.LBLsTATUS.Dock = System.Windows.Forms.DockStyle.Bottom
-        Me.LBLsTATUS.Location = New System.Drawing.Point(0, 408)
-        Me.LBLsTATUS.Name = "LBLsTATUS"
-        Me.LBLsTATUS.Size = New System.Drawing.Size(729, 21)
-        Me.LBLsTATUS.TabIndex = 4
-        Me.LBLsTATUS.Text = "Label1"
+        Me.lblStatus.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.lblStatus.Location = New System.Drawing.Point(0, 408)
+        Me.lblStatus.Name = "lblStatus"
+        Me.lblStatus.Size = New System.Drawing.Size(729, 21)
+        Me.lblStatus.TabIndex = 4
+        Me.lblStatus.Text = "Label1"
         '
         'TabControl1
         '
@@ -620,7 +620,7 @@ Partial Class Form1
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(729, 429)
         Me.Controls.Add(Me.TabControl1)
-        Me.Controls.Add(Me.LBLsTATUS)
+        Me.Controls.Add(Me.lblStatus)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.Name = "Form1"
@@ -641,7 +641,7 @@ Partial Class Form1
 
     End Sub
     Private WithEvents ServiceController1 As System.ServiceProcess.ServiceController
-    Friend WithEvents LBLsTATUS As System.Windows.Forms.Label
+    Friend WithEvents lblStatus As System.Windows.Forms.Label
     Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
     Friend WithEvents TabPage1 As System.Windows.Forms.TabPage
     Friend WithEvents TabPage2 As System.Windows.Forms.TabPage

@@ -40,11 +40,11 @@ Public Class Form1
             Button4.Enabled = eState
             Button4.Refresh()
         End If
-        If LBLsTATUS.InvokeRequired Then
+        If lblStatus.InvokeRequired Then
             Dim MyDelegate As New SetTextDelegate(AddressOf ChangeText)
             Me.BeginInvoke(MyDelegate, New Object() {TheText, eState, lState})
         Else
-            LBLsTATUS.Text = "Status: " & lState
+            lblStatus.Text = "Status: " & lState
         End If
     End Sub
 
@@ -196,7 +196,7 @@ Public Class Form1
         End Try
     End Sub
 
-    Private Sub LBLsTATUS_Click(sender As Object, e As EventArgs) Handles LBLsTATUS.Click
+    Private Sub lblStatus_Click(sender As Object, e As EventArgs) Handles lblStatus.Click
 
     End Sub
 

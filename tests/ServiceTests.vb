@@ -7,10 +7,10 @@ Public Class ServiceTests
             Assert.Equal("Starten", f.Button4.Text)
             f.Button4.PerformClick()
             Assert.Equal("Beenden", f.Button4.Text)
-            Assert.Equal("Status: gestartet", f.LBLsTATUS.Text)
+            Assert.Equal("Status: gestartet", f.lblStatus.Text)
             f.Button4.PerformClick()
             Assert.Equal("Starten", f.Button4.Text)
-            Assert.Equal("Status: beendet", f.LBLsTATUS.Text)
+            Assert.Equal("Status: beendet", f.lblStatus.Text)
         End Using
     End Sub
 
@@ -19,15 +19,15 @@ Public Class ServiceTests
         WriteConfig("Datenanbindung=Access-Datenbank", "Datenpfad=" & MakeAccessData())
         Dim service As New System.ServiceProcess.ServiceController() With {.ServiceName = "SolvaTorMailer"}
         Using f As Form1 = ShowForm()
-            Assert.Equal("Status: beendet", f.LBLsTATUS.Text)
+            Assert.Equal("Status: beendet", f.lblStatus.Text)
             service.Start()
             Try
                 Dim deadline As Date = Now.AddSeconds(5)
-                While f.LBLsTATUS.Text <> "Status: gestartet" AndAlso Now < deadline
+                While f.lblStatus.Text <> "Status: gestartet" AndAlso Now < deadline
                     Application.DoEvents()
                     Threading.Thread.Sleep(50)
                 End While
-                Assert.Equal("Status: gestartet", f.LBLsTATUS.Text)
+                Assert.Equal("Status: gestartet", f.lblStatus.Text)
             Finally
                 service.Stop()
             End Try

@@ -9,7 +9,7 @@ Public Class StartTests
             Assert.Equal("2525", f.txtPort.Text)
             Assert.Equal("admin", f.txtUsername.Text)
             Assert.Equal("geheim", f.txtPassword.Text)
-            Assert.Equal("Status: beendet", f.LBLsTATUS.Text)
+            Assert.Equal("Status: beendet", f.lblStatus.Text)
         End Using
     End Sub
 
