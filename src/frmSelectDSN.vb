@@ -49,11 +49,9 @@ Public Class frmSelectDSN
             regString = regKeyOdbcIniDSN.GetValue("Database", "")
             If regString <> "" Then
                 strConnect = strConnect & "Database=" & regString & ";"
-                Dim strDatabase As String = regString
             End If
             regString = regKeyOdbcIniDSN.GetValue("Server", "")
             If regString <> "" Then
-                Dim server As String = regString
                 strConnect = strConnect & "Server=" & regString & ";"
             End If
             regString = regKeyOdbcIniDSN.GetValue("Trusted_Connection", "")
@@ -79,7 +77,6 @@ Public Class frmSelectDSN
                 ' name. Registry key names ignore case.
                 regString = regKeyOdbcIniDSN.GetValue(strDSN, "")
                 If regString <> "" Then
-                    Dim driver As String = regString
                     strConnect = strConnect & "Driver=" & regString & ";"
                 End If
             End If

@@ -30,7 +30,7 @@ Module modDatabase
             Dim tableName As String = "sysOptions"
 
             tableOwner = getTableOwner(tableName)
-            If [tableOwner] <> "" Then tableName = [tableOwner] & "." & tableName
+            If tableOwner <> "" Then tableName = tableOwner & "." & tableName
 
             ' getTableOwner closes the connection, so it has to be reopened here.
             If Not dbConn.State = ConnectionState.Open Then dbConn.Open()
@@ -72,7 +72,7 @@ Module modDatabase
     ''' caller then sees Nothing.
     ''' </summary>
     Public Sub OpenConnection()
-        Dim Connect As String, Provider As String
+        Dim Connect As String
         Dim Registry As Microsoft.Win32.RegistryKey
         Dim server As String, pwd As String, Uid As String
         Dim database As String, UsePSI As Boolean = False

@@ -181,7 +181,6 @@ Module modSendMail
 
     Sub SendTest(ByVal sFrom As String, ByVal sTo As String)
         Try
-            Dim pwd As String = glbPWD
             Dim smtp As New SmtpClient
             Dim m As New MailMessage
 
@@ -200,7 +199,6 @@ Module modSendMail
             smtp.EnableSsl = glbUseSSL
             smtp.Host = glbServer
 
-            m = New MailMessage
             m.From = New System.Net.Mail.MailAddress(sFrom)
             m.ReplyToList.Add(m.From)
 
@@ -249,9 +247,6 @@ Module modSendMail
             imageElement = element.DomElement
             If imageElement.src.StartsWith("file://") Then
                 Dim fullpath As String = imageElement.src.Substring(8)
-                ' InStrRev is 1-based and Substring is 0-based, so this gives the text after the
-                ' last dot. For example "a.png" gives "png".
-                Dim ext As String = fullpath.Substring(InStrRev(fullpath, "."))
                 Dim fi As New IO.FileInfo(fullpath)
                 Dim newPath As String = tempPath & fi.Name
                 ' The image is scaled to the width and height the HTML shows and saved in the temp
@@ -573,8 +568,7 @@ Module modSendMail
             ' Subject
             myMail.Subject = tNZ(dt("emSubject"), "")
             ' Textfelder holen
-            Dim emHTMLBody As String = ""
-            emHTMLBody = tNZ(dt("emHTMLBody"), "")
+            Dim emHTMLBody As String = tNZ(dt("emHTMLBody"), "")
             Dim emBody As String = tNZ(dt("emBody"), "")
 
             ' Hat der Datensatz ein Textfeld ?
@@ -688,7 +682,7 @@ Module modSendMail
             Retval = GetPrivateProfileString("Einstellungen", "SaveToEML", "", temp, Len(temp), (buf))
             If Retval > 0 Then glbSaveToEML = Val(temp.Substring(0, Retval).Trim) <> 0
             Retval = GetPrivateProfileString("Einstellungen", "Interval", "", temp, Len(temp), (buf))
-            If Retval > 0 Then glbInterval = Val(temp.Substring(0, CInt(Retval)).Trim)
+            If Retval > 0 Then glbInterval = Val(temp.Substring(0, Retval).Trim)
             Retval = GetPrivateProfileString("Einstellungen", "Datenanbindung", "", temp, Len(temp), (buf))
             If Retval > 0 Then glbDatenanbindung = temp.Substring(0, Retval)
             Retval = GetPrivateProfileString("Einstellungen", "Datenconnect", "", temp, Len(temp), (buf))
