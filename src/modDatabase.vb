@@ -85,7 +85,7 @@ Module modDatabase
             If Not glbDatenpfad.EndsWith("\") Then glbDatenpfad = glbDatenpfad & "\"
 
             If Microsoft.VisualBasic.FileIO.FileSystem.FileExists(glbDatenpfad & "frdaten.mdb") Then
-                glbConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & glbDatenpfad & "frdaten.mdb"
+                glbConnectionString = "Provider=" & glbProvider & ";Data Source=" & glbDatenpfad & "frdaten.mdb"
                 If glbDatabasePassword & "" <> "" Then glbConnectionString = glbConnectionString & ";Jet OLEDB:Database Password=" & glbDatabasePassword
                 dbConn = New OleDb.OleDbConnection(glbConnectionString)
             End If
