@@ -300,7 +300,7 @@ Public Class Form1
         ' getTableOwner returning "" means the table name is used without an owner.
         MailsTable = getTableOwner("EMailsToSend")
         If MailsTable <> "" Then
-            MailsTable = MailsTable & ".EmailsToSend"
+            MailsTable = MailsTable & ".EMailsToSend"
         Else
             MailsTable = "EMailsToSend"
         End If
@@ -445,7 +445,7 @@ Public Class Form1
 
             MailsTable = getTableOwner("EMailsToSend")
             If MailsTable <> "" Then
-                MailsTable = MailsTable & ".EmailsToSend"
+                MailsTable = MailsTable & ".EMailsToSend"
             Else
                 MailsTable = "EMailsToSend"
             End If
@@ -474,7 +474,7 @@ Public Class Form1
 
             MailsTable = getTableOwner("EMailsToSend")
             If MailsTable <> "" Then
-                MailsTable = MailsTable & ".EmailsToSend"
+                MailsTable = MailsTable & ".EMailsToSend"
             Else
                 MailsTable = "EMailsToSend"
             End If
