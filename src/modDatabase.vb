@@ -75,7 +75,7 @@ Module modDatabase
         Dim Connect As String
         Dim Registry As Microsoft.Win32.RegistryKey
         Dim server As String, pwd As String, Uid As String
-        Dim database As String, UsePSI As Boolean = False
+        Dim database As String, UseSSPI As Boolean = False
 
         server = "" : database = "" : pwd = "" : Uid = ""
         'glbDatenanbindung aus *.config-Datei wurde bereits ausgelesen
@@ -97,7 +97,7 @@ Module modDatabase
             ' entry below only fills the ones still empty.
             server = GetValueFromString(glbConnectionString, "Server")
             Connect = GetValueFromString(glbConnectionString, "Trusted_Connection")
-            If Connect <> "" Then UsePSI = True
+            If Connect <> "" Then UseSSPI = True
             database = GetValueFromString(glbConnectionString, "Database")
             pwd = GetValueFromString(glbConnectionString, "PWD")
             Uid = GetValueFromString(glbConnectionString, "UID")
@@ -114,14 +114,14 @@ Module modDatabase
                     Connect = Registry.GetValue("Trusted_Connection", "")
                     ' Any non-empty Trusted_Connection value, from either source, switches to
                     ' Integrated Security=SSPI.
-                    If Not UsePSI Then UsePSI = (Connect <> "")
+                    If Not UseSSPI Then UseSSPI = (Connect <> "")
                     If pwd = "" Then pwd = Registry.GetValue("PWD")
                     If Uid = "" Then Uid = Registry.GetValue("UID")
                 End If
             End If
             Connect = "Provider=SQLOleDB;"
             If server <> "" Then Connect = Connect & "Data Source=" & server & ";"
-            If UsePSI Then Connect = Connect & "Integrated Security=SSPI;"
+            If UseSSPI Then Connect = Connect & "Integrated Security=SSPI;"
             If database <> "" Then Connect = Connect & "Initial Catalog=" & database & ";"
             If pwd <> "" Then Connect = Connect & "Password=" & pwd & ";"
             If Uid <> "" Then Connect = Connect & "User Id=" & Uid & ";"
